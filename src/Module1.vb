@@ -123,7 +123,7 @@ Module Module1
     End Sub
     Sub ProcessUpdate()
 
-        If My.Computer.Network.IsAvailable = True AndAlso My.Computer.Network.Ping("172.25.6.48") = True AndAlso IO.Directory.Exists(RemoteUri) = False Then
+        If My.Computer.Network.IsAvailable = True AndAlso My.Computer.Network.Ping(server_IP) = True AndAlso IO.Directory.Exists(RemoteUri) = False Then
             Dim result As DialogResult = MsgBox("Không truy cập được vào Server !" & vbCrLf & _
                                                 "Hoặc cấu hình đường dẫn trong file Update.xml sai." & vbCrLf & _
                                                 "Liên hệ IT số 100 Hoặc 200 để kiểm tra quyền truy cập vào các thư mục chia sẻ trên server của máy !" & vbCrLf & _
@@ -137,7 +137,7 @@ Module Module1
             Else
                 Application.Exit()
             End If
-        ElseIf (My.Computer.Network.IsAvailable = True AndAlso My.Computer.Network.Ping("172.25.6.48") = False) Then
+        ElseIf (My.Computer.Network.IsAvailable = True AndAlso My.Computer.Network.Ping(server_IP) = False) Then
             Dim result As DialogResult = MsgBox("Không truy cập được vào Server !" & vbCrLf & _
                                                 "Hoặc cấu hình đường dẫn trong file Update.xml sai." & vbCrLf & _
                                                 "Liên hệ IT số 100 Hoặc 200 để kiểm tra quyền truy cập vào các thư mục chia sẻ trên server của máy !" & vbCrLf & _

@@ -28,6 +28,7 @@ Public Class Frmautoupdate
         ' Stop the timer first so this tick runs the update only once.
         Timer1.Enabled = False
         KillAppExe()
+        Kill_Getdata()
         ProcessUpdate()
         ' Ends the process at once with exit code 1.
         Environment.Exit(1)
