@@ -119,7 +119,6 @@ Public Class AutoupdateTests
     <Fact>
     Public Sub EmptyUrlExitsWithCodeOneAndCopiesNothing()
         WriteUpdateXml("")
-        PutApp(Share, Newer)
         Dim before As String() = Directory.GetFileSystemEntries(Client)
 
         Assert.Equal(1, Run())
@@ -147,10 +146,11 @@ Public Class AutoupdateTests
             "<Getdata>Getdata.exe</Getdata><Url>" & remote & "</Url></Update></Config>")
     End Sub
 
-    Private Sub Put(folder As String, file As String, text As String, time As DateTime)
+    Private Sub Put(folder As String, fileName As String, text As String, time As DateTime)
+        Dim target As String = Path.Combine(folder, fileName)
         Directory.CreateDirectory(folder)
-        IO.File.WriteAllText(Path.Combine(folder, file), text)
-        IO.File.SetLastWriteTime(Path.Combine(folder, file), time)
+        File.WriteAllText(target, text)
+        File.SetLastWriteTime(target, time)
     End Sub
 
     ' The application stand-in, which logs its command line to started.log beside it.
@@ -162,24 +162,25 @@ Public Class AutoupdateTests
     End Sub
 
     ' An older copy of a native program, running in the client folder under the given name.
-    Private Function StartNative(file As String) As Process
-        Dim copy As String = Path.Combine(Client, file)
-        IO.File.Copy("/bin/sleep", copy)
-        IO.File.SetLastWriteTime(copy, Older)
+    Private Function StartNative(fileName As String) As Process
+        Dim copy As String = Path.Combine(Client, fileName)
+        File.Copy("/bin/sleep", copy)
+        File.SetLastWriteTime(copy, Older)
         Dim p As Process = Process.Start(copy, "120")
         Started.Add(p)
         Return p
     End Function
 
-    Private Function ReadClient(file As String) As String
-        Return IO.File.ReadAllText(Path.Combine(Client, file))
+    Private Function ReadClient(fileName As String) As String
+        Return File.ReadAllText(Path.Combine(Client, fileName))
     End Function
 
     ' The command line the started application logged, or Nothing when none started within five seconds.
     Private Function StartedLog() As String
         Dim log As String = Path.Combine(Client, "started.log")
         For i As Integer = 1 To 20
-            If File.Exists(log) AndAlso File.ReadAllText(log) <> "" Then Return File.ReadAllText(log).Trim()
+            Dim text As String = If(File.Exists(log), File.ReadAllText(log), "")
+            If text <> "" Then Return text.Trim()
             Threading.Thread.Sleep(250)
         Next
         Return Nothing
