@@ -14,7 +14,7 @@ Module Module1
     '--- Entry point ---
     Sub Main()
         Try
-            If Not System.IO.File.Exists("Update.xml") Then
+            If Not System.IO.File.Exists(Application.StartupPath & "\Update.xml") Then
                 Dim result As DialogResult = MsgBox("Không tồn tại file Update.xml !" & vbCrLf & _
                                                     "Liên hệ IT số 100 Hoặc 200 để kiểm tra quyền truy cập vào các thư mục chia sẻ trên server của máy !" & vbCrLf & _
                                                     "Bấm Ok để tiếp tục chạy chương trình và bạn hoàn toàn phải chịu trách nhiêm nếu có lỗi như vậy mà không báo IT!" & vbCrLf & _
@@ -28,7 +28,7 @@ Module Module1
                     Application.Exit()
                 End If
             Else
-                Dim config As XDocument = XDocument.Load("Update.xml")
+                Dim config As XDocument = XDocument.Load(Application.StartupPath & "\Update.xml")
                 'lay gia tri cua node 
                 Dim q = From xe In config.XPathSelectElements("//Update") _
                             Select Appfile = xe.Element("Appfile").Value, User = xe.Element("User").Value, ServerManifest = xe.Element("ServerManifest").Value _
@@ -136,6 +136,7 @@ Module Module1
                 End If
             Else
                 Application.Exit()
+                Exit Sub
             End If
         ElseIf (My.Computer.Network.IsAvailable = True AndAlso My.Computer.Network.Ping(server_IP) = False) Then
             Dim result As DialogResult = MsgBox("Không truy cập được vào Server !" & vbCrLf & _
@@ -150,6 +151,7 @@ Module Module1
                 End If
             Else
                 Application.Exit()
+                Exit Sub
             End If
         ElseIf My.Computer.Network.IsAvailable = False Then
             Dim result As DialogResult = MsgBox("Không truy cập được vào Server !" & vbCrLf & _
@@ -164,6 +166,7 @@ Module Module1
                 End If
             Else
                 Application.Exit()
+                Exit Sub
             End If
         End If
         Dim filemdb As String() = System.IO.Directory.GetFiles(Application.StartupPath, "*.mdb")
@@ -341,16 +344,17 @@ Module Module1
         Dim x As Double
         Dim y As Double
         Dim time As DateTime
-        myForm.ProgressBar1.Maximum = myList.Length
+        If Not bQuiet Then myForm.ProgressBar1.Maximum = myList.Length
         Dim intProduct As Integer = 0
         For Each f As String In myList
             If System.IO.Directory.Exists(f) Then
-                CopyDirectory(f, Dest _
+                intProduct += CopyDirectory(f, Dest _
                  & System.IO.Path.GetFileName(f), True)
             Else
                 'copy file neu file tren server moi hon
                 time = File.GetLastWriteTime(f)
                 x = Convert.ToDouble((time.ToString("yyyyMMddHH24mmss")))
+                y = 0
                 If System.IO.File.Exists(Dest & System.IO.Path.GetFileName(f)) Then
                     time = File.GetLastWriteTime(Dest & System.IO.Path.GetFileName(f))
                     y = Convert.ToDouble((time.ToString("yyyyMMddHH24mmss")))
@@ -361,8 +365,8 @@ Module Module1
                     Showfilecopied(myFiles.Count, f, Dest & System.IO.Path.GetFileName(f))
                 End If
             End If
-            IncrementProgress()
+            If Not bQuiet Then IncrementProgress()
         Next
-        Return myFiles.Count()
+        Return myFiles.Count() + intProduct
     End Function
 End Module

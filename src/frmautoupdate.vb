@@ -11,7 +11,7 @@ Public Class Frmautoupdate
     Private m_Stop_pro As String
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Stop_pro = "no"
-        Dim mt As Threading.Mutex ' a mutex is a systemwide named synchronization object
+        Static mt As Threading.Mutex ' a mutex is a systemwide named synchronization object; Static keeps it open while this form lives
         Dim mtexApp As Boolean ' bool to test against
         mt = New System.Threading.Mutex(True, "UpdateRunning", mtexApp) ' instantiate the mutex and set it's name
         ' mtexApp is True only when this call created the named mutex, so no other updater has it

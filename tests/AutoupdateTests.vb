@@ -32,7 +32,7 @@ Public Class AutoupdateTests
         For Each p As Process In Started
             If Not p.HasExited Then p.Kill()
         Next
-        Directory.Delete(Share, True)
+        If Directory.Exists(Share) Then Directory.Delete(Share, True)
         Directory.Delete(Client, True)
     End Sub
 
@@ -69,12 +69,15 @@ Public Class AutoupdateTests
         WriteUpdateXml(Url)
         PutApp(Share, Newer)
         Put(Share, "Notes.txt", "share", Newer)
+        ' Older than the client's own Update.xml: kept, and no reason to skip the files listed after it.
+        Put(Share, "Update.xml", "share", Older)
         Put(Path.Combine(Share, "Sub"), "Inner.dat", "share", Newer)
 
         Run()
 
         Assert.Equal("share", ReadClient("Notes.txt"))
         Assert.Equal("share", ReadClient(Path.Combine("Sub", "Inner.dat")))
+        Assert.NotEqual("share", ReadClient("Update.xml"))
         Assert.Equal("App.exe|" & Client & "|manifest.xml|user01", StartedLog())
     End Sub
 
@@ -108,6 +111,17 @@ Public Class AutoupdateTests
     End Sub
 
     <Fact>
+    Public Sub CancelWhenTheShareIsGoneAtUpdateTimeEndsTheProgram()
+        WriteUpdateXml(Url)
+        PutApp(Client, Older)
+        PutApp(Share, Newer)
+
+        Assert.Equal(1, Run("Escape", Sub() Directory.Delete(Share, True)))
+
+        Assert.Null(StartedLog())
+    End Sub
+
+    <Fact>
     Public Sub MissingUpdateXmlAsksAndStartsNothing()
         PutApp(Client, Older)
 
@@ -126,12 +140,17 @@ Public Class AutoupdateTests
         Assert.Equal(before, Directory.GetFileSystemEntries(Client))
     End Sub
 
-    ' Runs the program to its end; key answers the CALVETRO message box as a user would.
-    Private Function Run(Optional key As String = Nothing) As Integer
+    ' Runs the program to its end; key answers the CALVETRO message box as a user would, and shown runs once the
+    ' update window is up, before its timer starts the update.
+    Private Function Run(Optional key As String = Nothing, Optional shown As Action = Nothing) As Integer
         Dim info As New ProcessStartInfo("mono", "Autoupdate.exe") With {.WorkingDirectory = Client}
         info.Environment("MONO_IOMAP") = "all"
         Dim program As Process = Process.Start(info)
         Started.Add(program)
+        If shown IsNot Nothing Then
+            Process.Start("xdotool", "search --sync --name ""Auto update""").WaitForExit()
+            shown()
+        End If
         If key IsNot Nothing Then
             ' The trailing sleep keeps xdotool alive while the program lists the running processes.
             Started.Add(Process.Start("xdotool", "search --sync --name CALVETRO key --window %1 " & key & " sleep 3"))
