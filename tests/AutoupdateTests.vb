@@ -148,7 +148,9 @@ Public Class AutoupdateTests
         Dim program As Process = Process.Start(info)
         Started.Add(program)
         If shown IsNot Nothing Then
-            Process.Start("xdotool", "search --sync --name ""Auto update""").WaitForExit()
+            Dim search As Process = Process.Start("xdotool", "search --sync --name ""Auto update""")
+            Started.Add(search)
+            Assert.True(search.WaitForExit(60000), "the update window did not show")
             shown()
         End If
         If key IsNot Nothing Then
