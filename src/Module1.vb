@@ -188,12 +188,12 @@ Module Module1
         Try
             'copy file' ---- my function : copy file if the server file is newer
             Dim myFiles As New ArrayList
-            Dim textfiles() As String = System.IO.Directory.GetFiles(RemoteUri)
+            Dim serverFiles() As String = System.IO.Directory.GetFiles(RemoteUri)
             Dim y As Double
             Dim x As Double
             Dim time As DateTime
 
-            InitProgress(textfiles.Count)
+            InitProgress(serverFiles.Count)
 
             'get Cap nhat file moi nhat ko chay 
             Dim Appexename As String = System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath).ToUpper
@@ -201,7 +201,7 @@ Module Module1
             Dim count_file_copied As Integer = 0
             Dim nameapp As String = ExeFile.Replace(".exe", "")
 
-            For Each item As String In textfiles
+            For Each item As String In serverFiles
                 Dim words As String() = item.Split("\")
                 Dim filenames As String = words(words.Length - 1)
                 If Right(item, 3).ToUpper <> "MDB" _
@@ -345,10 +345,10 @@ Module Module1
         Dim y As Double
         Dim time As DateTime
         If Not bQuiet Then myForm.ProgressBar1.Maximum = myList.Length
-        Dim intProduct As Integer = 0
+        Dim intSubfolderFiles As Integer = 0
         For Each f As String In myList
             If System.IO.Directory.Exists(f) Then
-                intProduct += CopyDirectory(f, Dest _
+                intSubfolderFiles += CopyDirectory(f, Dest _
                  & System.IO.Path.GetFileName(f), True)
             Else
                 'copy file neu file tren server moi hon
@@ -367,6 +367,6 @@ Module Module1
             End If
             If Not bQuiet Then IncrementProgress()
         Next
-        Return myFiles.Count() + intProduct
+        Return myFiles.Count() + intSubfolderFiles
     End Function
 End Module

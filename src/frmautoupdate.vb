@@ -9,7 +9,7 @@ Public Class Frmautoupdate
         End Set
     End Property
     Private m_Stop_pro As String
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Frmautoupdate_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Stop_pro = "no"
         Static mt As Threading.Mutex ' a mutex is a systemwide named synchronization object; Static keeps it open while this form lives
         Dim mtexApp As Boolean ' bool to test against
